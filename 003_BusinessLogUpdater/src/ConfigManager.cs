@@ -1,0 +1,214 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Xml;
+using Microsoft.VisualBasic.CompilerServices;
+
+namespace BusinessLogUpdater
+{
+    /// <summary>
+    /// Reads and writes single values in an XML settings file with a "configuration" root, each key
+    /// as a child element holding its value in a "valore" attribute. When encryption is on, the
+    /// file on disk is kept encrypted between calls and decrypted only while a read runs.
+    /// </summary>
+    public class ConfigManager
+    {
+        private bool m_CreaBackup;
+        private bool m_Cripta;
+        private string m_FileName;
+        private System.Xml.XmlDocument xmldoc;
+        private const string ConfigSectionName = "configuration";
+        private const string ValueAttributeName = "valore";
+        Crypto cry = new Crypto("CONFIG_ENCRYPTION_KEY");
+
+        public ConfigManager(string FileName, bool CreaBackup)
+            : this(FileName, CreaBackup, false)
+        {
+        }
+
+        /// <summary>
+        /// A missing file is created with its directory and an empty root, so reads on a fresh
+        /// install return an empty string and do not throw.
+        /// </summary>
+        public ConfigManager(string FileName, bool CreaBackup, bool CriptaConfig)
+        {
+            m_FileName = FileName;
+            m_CreaBackup = CreaBackup;
+            m_Cripta = CriptaConfig;
+
+            xmldoc = new System.Xml.XmlDocument();
+            FileInfo fi = new FileInfo(FileName);
+            if (!fi.Exists)
+            {
+                if (!fi.Directory.Exists)
+                {
+                    fi.Directory.Create();
+                }
+
+                xmldoc.AppendChild(xmldoc.CreateXmlDeclaration("1.0", "utf-8", ""));
+                xmldoc.AppendChild(xmldoc.CreateElement(ConfigSectionName));
+                xmldoc.Save(m_FileName);
+            }
+            else
+            {
+                // The file is parsed here as plain XML, before any encryption step, so with
+                // encryption on it must still be plain text when this object is built.
+                xmldoc.Load(m_FileName);
+            }
+            if (m_Cripta)
+            {
+                // With encryption on, the file is encrypted right after loading, so each
+                // construction encrypts the current contents once more.
+                this.CriptaFile(m_FileName);
+            }
+        }
+
+        /// <summary>
+        /// Returns an empty string when the key is absent. A key element without a "valore"
+        /// attribute throws a NullReferenceException.
+        /// </summary>
+        public string LeggiValoreConfig(string Chiave)
+        {
+            string retValue = string.Empty;
+            if (m_Cripta)
+            {
+                // The in-memory document is what gets read, so decrypting and re-encrypting the
+                // file here changes no result. It only leaves the file encrypted again afterwards.
+                this.DeCriptaFile(m_FileName);
+            }
+            System.Xml.XmlElement nd = this.TrovaNodo(ConfigSectionName, xmldoc);
+            System.Xml.XmlElement nd2 = this.TrovaNodo(Chiave, nd);
+            if (nd2 != null)
+            {
+                retValue = nd2.Attributes[ValueAttributeName].Value;
+            }
+            if (m_Cripta)
+            {
+                this.CriptaFile(m_FileName);
+            }
+            return retValue;
+        }
+                
+        /// <summary>
+        /// Adds the key or overwrites its value, then saves the whole in-memory document, replacing
+        /// any changes made to the file by others since it was loaded.
+        /// </summary>
+        public void SalvaConfig(string Chiave, string Valore)
+        {
+            System.Xml.XmlElement nd = TrovaNodo(ConfigSectionName, xmldoc);
+
+            System.Xml.XmlElement nd2 = TrovaNodo(Chiave, nd);
+
+            if (nd2 == null)
+            {
+                nd2 = xmldoc.CreateElement(Chiave);
+                nd2.SetAttribute(ValueAttributeName, Valore);
+                nd.AppendChild(nd2);
+            }
+            else
+            {
+                nd2.Attributes[ValueAttributeName].Value = Valore;
+            }
+
+            // The backup copies the file as it was before this save, so the .bak file holds the
+            // previous state.
+            if (m_CreaBackup)
+            {
+                CreaBackup();
+            }
+            xmldoc.Save(m_FileName);
+            if (m_Cripta)
+            {
+                this.CriptaFile(m_FileName);
+            }
+        }
+                
+        /// <summary>
+        /// Backup failures are swallowed, so a save still goes ahead when the copy fails. Delete
+        /// goes first because File.Copy without overwrite throws when the target exists.
+        /// </summary>
+        private void CreaBackup()
+        {
+            try
+            {
+                string fileBak = m_FileName + ".bak";
+                File.Delete(fileBak);
+                File.Copy(m_FileName, fileBak);
+            }
+            catch (Exception ex)
+            {
+                ProjectData.SetProjectError(ex);
+                Exception _Exception = ex;
+                ProjectData.ClearProjectError();
+            }
+        }
+
+        /// <summary>
+        /// Returns the first direct child whose name matches exactly and case-sensitively, or null.
+        /// A match that is not an element, such as a comment node, makes the cast throw.
+        /// </summary>
+        private System.Xml.XmlElement TrovaNodo(string NomeNodo, System.Xml.XmlNode nd)
+        {
+            System.Xml.XmlNode nd2 = null;
+            IEnumerator enumerator = null;
+            try
+            {
+                enumerator = nd.ChildNodes.GetEnumerator();
+                while (enumerator.MoveNext())
+                {
+                    System.Xml.XmlNode nd3 = (System.Xml.XmlNode)enumerator.Current;
+                    if (Operators.CompareString(nd3.Name, NomeNodo, false) == 0)
+                    {
+                        nd2 = nd3;
+                        break;
+                    }
+                }
+            }
+            finally
+            {
+                if (enumerator is IDisposable)
+                {
+                    ((IDisposable)enumerator).Dispose();
+                }
+            }
+            return (System.Xml.XmlElement)nd2;
+        }
+
+        /// <summary>
+        /// Rewrites the file in place with its own Base64 ciphertext. Calling it twice stacks two
+        /// layers of encryption.
+        /// </summary>
+        public void CriptaFile(string fn)
+        {
+            string strInput = string.Empty;
+            StreamReader sr = new StreamReader(fn);
+            strInput = sr.ReadToEnd();
+            sr.Close();
+            sr.Dispose();
+            string outputString = cry.EncryptData(strInput);
+            StreamWriter sw = new StreamWriter(fn);
+            sw.Write(outputString);
+            sw.Close();
+            sw.Dispose();
+        }
+
+        /// <summary>
+        /// Needs the file to hold Base64 text from CriptaFile. Plain XML makes
+        /// Convert.FromBase64String throw.
+        /// </summary>
+        public void DeCriptaFile(string fn)
+        {
+            string strInput = string.Empty;            
+            StreamReader sr = new StreamReader(fn);
+            strInput = sr.ReadToEnd();
+            sr.Close();
+            sr.Dispose();
+            string outputString = cry.DecryptData(strInput);
+            StreamWriter sw = new StreamWriter(fn);
+            sw.Write(outputString);
+            sw.Close();
+            sw.Dispose();
+        }
+    }
+}
