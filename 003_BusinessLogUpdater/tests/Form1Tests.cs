@@ -23,7 +23,7 @@ namespace BusinessLogUpdater.Tests
         /// Form1, clicks its button, answers Yes to every message box and prints each box's caption.
         /// </summary>
         [STAThread]
-        public static void Main()
+        static void Main()
         {
             Form1 form = new Form1();
             List<Form> viste = new List<Form> { form };
