@@ -230,7 +230,7 @@ Public Class TransEvents
                 Case "0xc0000234"
                     smsg = Blog.Localizer.Traduzioni.Traduci("events.0xc0000234", m_LinguaAttiva)
                 Case "0xc0000380"
-                    smsg = Blog.Localizer.Traduzioni.Traduci("events.0xc0000234", m_LinguaAttiva)
+                    smsg = Blog.Localizer.Traduzioni.Traduci("events.0xc0000380", m_LinguaAttiva)
                 Case "0xc0000413"
                     smsg = Blog.Localizer.Traduzioni.Traduci("events.0xc0000413", m_LinguaAttiva)
             End Select

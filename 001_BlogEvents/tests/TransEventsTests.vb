@@ -29,6 +29,7 @@ Public Class TransEventsTests
     Sub CercaStatus_MotivoDalSottostato()
         Assert.Equal("Password errata", TransEvents.CercaStatus(Fallito4625, "4625"))
         Assert.Equal("Nome utente o password errati", TransEvents.CercaStatus(Evento("status:0xc000006d"), "529"))
+        Assert.Equal("PIN della smart card errato", TransEvents.CercaStatus(Evento("substatus:0xc0000380"), "4625"))
         Assert.Equal("", TransEvents.CercaStatus(Fallito4625, "4624"))
     End Sub
 

@@ -66,9 +66,12 @@ namespace BusinessLogUpdater.Tests
         [Fact]
         public void SenzaProgrammaPrincipaleAvvisaSoltanto()
         {
+            int servizio = Installazione.Avvia(Cartella);
+            Installazione.Attendi(() => Installazione.Registrati(Cartella, " - ") > 0);
             Assert.Equal(new[] { "Program missing" }, Clicca());
             File.WriteAllText(Path.Combine(Cartella, "blogservice.exe"), "");
             Assert.Equal(new[] { "Old service found", "Program missing" }, Clicca());
+            Assert.Equal(servizio, Installazione.Servizio());
         }
 
         [Fact]
