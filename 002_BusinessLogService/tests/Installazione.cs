@@ -63,9 +63,10 @@ namespace BusinessLogService.Tests
         /// <summary>Ends the service as its stop does, and waits until it and the programs it ran are gone.</summary>
         public static void Ferma()
         {
-            if (Servizio() != 0)
+            int pid = Servizio();
+            if (pid != 0)
             {
-                Esegui("kill", "-TERM " + Servizio());
+                Esegui("kill", "-TERM " + pid);
             }
             Attendi(() => Servizio() == 0 && Quanti("businesslogcloud") == 0 && Quanti("businesssyslog") == 0);
         }
