@@ -32,9 +32,9 @@ namespace BusinessLogService.Tests
         {
             Configura("<ServerSysLog valore=\"True\"/><TempoCiclo valore=\"1\"/>");
             Installazione.Avvia(cartella);
-            Installazione.Attendi(() => Installazione.Quanti("businesslogcloud") == 1 && Installazione.Quanti("businesssyslog") == 1);
-            Assert.Equal(1, Registrati("Eseguibile BusinessLogCloud avviato"));
-            Assert.Equal(1, Registrati("Eseguibile BusinessSysLog avviato"));
+            Installazione.Attendi(() => Registrati("Eseguibile BusinessLogCloud avviato") == 1 && Registrati("Eseguibile BusinessSysLog avviato") == 1);
+            Assert.Equal(1, Installazione.Quanti("businesslogcloud"));
+            Assert.Equal(1, Installazione.Quanti("businesssyslog"));
 
             Process.GetProcessesByName("businesslogcloud")[0].Kill();
             Installazione.Attendi(() => Registrati("Eseguibile BusinessLogCloud avviato") == 2, 90);
