@@ -60,12 +60,31 @@ namespace BusinessLogService.Tests
             return Servizio();
         }
 
+        /// <summary>
+        /// Whether the process is gone or catches SIGTERM. mono-service sets up its handler only after OnStart:
+        /// a SIGTERM before that ends it without its stop, and the programs it ran are left behind.
+        /// </summary>
+        static bool CatturaTerm(int pid)
+        {
+            string stato = "/proc/" + pid + "/status";
+            try
+            {
+                string riga = Array.Find(File.ReadAllLines(stato), r => r.StartsWith("SigCgt:"));
+                return (Convert.ToUInt64(riga.Substring(7).Trim(), 16) & (1UL << 14)) != 0;
+            }
+            catch (IOException)
+            {
+                return true;
+            }
+        }
+
         /// <summary>Ends the service as its stop does, and waits until it and the programs it ran are gone.</summary>
         public static void Ferma()
         {
             int pid = Servizio();
             if (pid != 0)
             {
+                Attendi(() => CatturaTerm(pid));
                 Esegui("kill", "-TERM " + pid);
             }
             Attendi(() => Servizio() == 0 && Quanti("businesslogcloud") == 0 && Quanti("businesssyslog") == 0);
