@@ -836,9 +836,9 @@ Public Class TransEvents
         If EventID = "1102" And (UserLog <> "system" And UserLog <> "nt authority" And UserLog <> "%2") Then
             CercaEccezioni = True
         End If
-        ' Environment.UserName is compared case-sensitively, and names from CercaUserLog are
-        ' lowercase.
-        If EventID = "1102" And UserLog = Environment.UserName Then
+        ' Names from CercaUserLog are lowercase, so Environment.UserName is compared in lowercase
+        ' too.
+        If EventID = "1102" And LCase(UserLog) = LCase(Environment.UserName) Then
             CercaEccezioni = False
         End If
         If EventID = "1102" And (UserLog = "system" Or UserLog = "nt authority" Or UserLog = "%2") Then
