@@ -52,14 +52,17 @@ namespace BusinessLogUpdater
             }
             else
             {
-                // The file is parsed here as plain XML, before any encryption step, so with
-                // encryption on it must still be plain text when this object is built.
+                // With encryption on, a file that an earlier run left encrypted (Base64, never
+                // starting with "<") is decrypted before it is parsed; a plain one is parsed as it is.
+                if (m_Cripta && !File.ReadAllText(m_FileName).TrimStart().StartsWith("<"))
+                {
+                    this.DeCriptaFile(m_FileName);
+                }
                 xmldoc.Load(m_FileName);
             }
             if (m_Cripta)
             {
-                // With encryption on, the file is encrypted right after loading, so each
-                // construction encrypts the current contents once more.
+                // With encryption on, the file, plain at this point, is encrypted right after loading.
                 this.CriptaFile(m_FileName);
             }
         }

@@ -64,6 +64,16 @@ namespace BusinessLogUpdater.Tests
         }
 
         [Fact]
+        public void LaConfigurazioneCriptataSiRiapre()
+        {
+            string config = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".xml");
+            Environment.SetEnvironmentVariable("BLOG_CHIAVE", "chiave della macchina");
+            new ConfigManager(config, false, true).SalvaConfig("Lingua", "it");
+            Assert.Equal("it", new ConfigManager(config, false, true).LeggiValoreConfig("Lingua"));
+            File.Delete(config);
+        }
+
+        [Fact]
         public void SenzaProgrammaPrincipaleAvvisaSoltanto()
         {
             int servizio = Installazione.Avvia(Cartella);

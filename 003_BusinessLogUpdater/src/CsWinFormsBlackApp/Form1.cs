@@ -132,10 +132,16 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
                     this.Update.UpdateInteractive(this, default(ErrorDisplayLevel));
 
                     // Loops until the main service reports Running, calling Start only while it is
-                    // Stopped. If the service is not installed, constructing the controller throws
-                    // and the catch reports it. If it never reaches Running, this loop never ends.
+                    // Stopped, half a second between checks. If the service is not installed,
+                    // constructing the controller throws and the catch reports it; if it does not
+                    // reach Running within a minute, the timeout is reported the same way.
+                    int attesa = 0;
                     while (!this.StatoServizio("BusinessLogService", ""))
                     {
+                        if (attesa >= 60000)
+                        {
+                            throw new System.TimeoutException();
+                        }
                         ServiceController servizio = new ServiceController("BusinessLogService");
                         servizio.Refresh();
                         if (servizio.Status == ServiceControllerStatus.Stopped)
@@ -143,6 +149,8 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
                             servizio.Start();
                         }
                         servizio.Dispose();
+                        Thread.Sleep(500);
+                        attesa += 500;
                     }
                 }
             }
@@ -187,6 +195,10 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
                     sc1.Close();
                     break;
                 }
+            }
+            foreach (ServiceController sc1 in sc)
+            {
+                sc1.Close();
             }
             return strRet;
         }
