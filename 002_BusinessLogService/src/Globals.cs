@@ -61,6 +61,10 @@ namespace BusinessLogService
 		{
 			get
 			{
+				if (Globals.Cry == null)
+				{
+					throw new InvalidOperationException("Chiave di cifratura mancante (variabile d'ambiente BLOG_CHIAVE)");
+				}
 				return Globals.IfNull(Globals.Cry.DecryptData(Globals.CR.LeggiValoreConfig("UtenteBlog")), "");
 			}
 		}
@@ -81,7 +85,12 @@ namespace BusinessLogService
 		{
 			Globals.FileConfigurazione = My.MyProject.Application.Info.DirectoryPath + "\\" + "config.xml";
 			Globals.CR = new ConfigManager(Globals.FileConfigurazione, true);
-			Globals.Cry = new Crypto("ENCRYPTION_KEY_PLACEHOLDER");
+			// The key of the encrypted settings is the machine's own, in its environment, not in the program.
+			string chiave = Environment.GetEnvironmentVariable("BLOG_CHIAVE");
+			if (chiave != null)
+			{
+				Globals.Cry = new Crypto(chiave);
+			}
 		}
 
 		public static string CercaInMessaggio(string messaggio, string voce, string chiave)

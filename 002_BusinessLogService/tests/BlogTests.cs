@@ -70,6 +70,14 @@ namespace BusinessLogService.Tests
             Assert.Equal(0, Registrati("avviato"));
         }
 
+        [Fact]
+        public void UtenteBlogSiDecriptaConLaChiaveDellaMacchina()
+        {
+            File.WriteAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "config.xml"), "<configuration><UtenteBlog valore=\"" + new Crypto("chiave della macchina").EncryptData("mario") + "\"/></configuration>");
+            Environment.SetEnvironmentVariable("BLOG_CHIAVE", "chiave della macchina");
+            Assert.Equal("mario", Globals.UtenteBlog);
+        }
+
         public void Dispose()
         {
             Installazione.Ferma();

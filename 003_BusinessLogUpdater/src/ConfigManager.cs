@@ -20,7 +20,7 @@ namespace BusinessLogUpdater
         private System.Xml.XmlDocument xmldoc;
         private const string ConfigSectionName = "configuration";
         private const string ValueAttributeName = "valore";
-        Crypto cry = new Crypto("CONFIG_ENCRYPTION_KEY");
+        Crypto cry;
 
         public ConfigManager(string FileName, bool CreaBackup)
             : this(FileName, CreaBackup, false)
@@ -36,6 +36,11 @@ namespace BusinessLogUpdater
             m_FileName = FileName;
             m_CreaBackup = CreaBackup;
             m_Cripta = CriptaConfig;
+            if (m_Cripta)
+            {
+                // The key is the machine's own, in its environment (BLOG_CHIAVE), not in the program.
+                cry = new Crypto(Environment.GetEnvironmentVariable("BLOG_CHIAVE"));
+            }
 
             xmldoc = new System.Xml.XmlDocument();
             FileInfo fi = new FileInfo(FileName);
