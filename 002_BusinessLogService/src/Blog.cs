@@ -26,53 +26,41 @@ namespace BusinessLogService
 
 		private static void AvviaProcessi()
 		{
-			string str = My.MyProject.Application.Info.DirectoryPath + "\\businesslogcloud.exe";
-			string str1 = My.MyProject.Application.Info.DirectoryPath + "\\businesssyslog.exe";
+			string fileCloud = My.MyProject.Application.Info.DirectoryPath + "\\businesslogcloud.exe";
+			string fileSysLog = My.MyProject.Application.Info.DirectoryPath + "\\businesssyslog.exe";
 			if (!BusinessLogService.Blog.ControllaAltreIstanze("businesslogcloud"))
 			{
-				Process.Start(str);
+				Process.Start(fileCloud);
 				Globals.ScriviTxt("Eseguibile BusinessLogCloud avviato");
 			}
-			if (System.IO.File.Exists(str1) & Globals.ServerSysLog)
+			if (System.IO.File.Exists(fileSysLog) & Globals.ServerSysLog)
 			{
 				if (!BusinessLogService.Blog.ControllaAltreIstanze("businesssyslog"))
 				{
-					Process.Start(str1);
+					Process.Start(fileSysLog);
 					Globals.ScriviTxt("Eseguibile BusinessSysLog avviato");
 				}
 			}
 		}
 
-		private static bool ControllaAltreIstanze(string f)
+		private static bool ControllaAltreIstanze(string NomeModulo)
 		{
-			bool length;
-			if ((int)Process.GetProcessesByName(Strings.LCase(Path.GetFileNameWithoutExtension(Strings.LCase(f)))).Length <= 0)
-			{
-				length = false;
-			}
-			else
-			{
-				length = true;
-			}
-			return length;
+			return Process.GetProcessesByName(Strings.LCase(Path.GetFileNameWithoutExtension(Strings.LCase(NomeModulo)))).Length > 0;
 		}
 
 		[DebuggerNonUserCode]
 		protected override void Dispose(bool disposing)
 		{
-			checked
+			try
 			{
-				try
+				if (disposing && this.components != null)
 				{
-					if ((!disposing ? false : this.components != null))
-					{
-						this.components.Dispose();
-					}
+					this.components.Dispose();
 				}
-				finally
-				{
-					base.Dispose(disposing);
-				}
+			}
+			finally
+			{
+				base.Dispose(disposing);
 			}
 		}
 
@@ -83,21 +71,21 @@ namespace BusinessLogService
 				try
 				{
 					Process[] processesByName = Process.GetProcessesByName(Strings.LCase(Path.GetFileNameWithoutExtension(Strings.LCase(NomeModulo))));
-					if ((int)processesByName.Length > 0)
+					if (processesByName.Length > 0)
 					{
 						Process process = processesByName[0];
 						process.Kill();
-						int num = 10000;
-						int num1 = 500;
-						int num2 = 0;
+						int attesaMassima = 10000;
+						int intervallo = 500;
+						int attesa = 0;
 						while (!process.HasExited)
 						{
-							if (num2 >= num)
+							if (attesa >= attesaMassima)
 							{
 								break;
 							}
-							Thread.Sleep(num1);
-							num2 += num1;
+							Thread.Sleep(intervallo);
+							attesa += intervallo;
 						}
 						if (!process.HasExited)
 						{
@@ -105,10 +93,9 @@ namespace BusinessLogService
 						}
 					}
 				}
-				catch (Exception exception)
+				catch (Exception ex)
 				{
-					ProjectData.SetProjectError(exception);
-					Exception ex = exception;
+					ProjectData.SetProjectError(ex);
 					Globals.ScriviTxt(string.Concat("KillaIstanza: ", ex.Message));
 					ProjectData.ClearProjectError();
 				}
@@ -119,8 +106,7 @@ namespace BusinessLogService
 		[DebuggerNonUserCode]
 		public static void Main()
 		{
-			ServiceBase[] serviceBaseArray = new ServiceBase[] { new Blog() };
-			ServiceBase.Run(serviceBaseArray);
+			ServiceBase.Run(new ServiceBase[] { new Blog() });
 		}
 
 		private static void OnTimedEvent(object source, ElapsedEventArgs e)
@@ -129,10 +115,9 @@ namespace BusinessLogService
 			{
 				BusinessLogService.Blog.AvviaProcessi();
 			}
-			catch (Exception exception)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(exception);
-				Exception ex = exception;
+				ProjectData.SetProjectError(ex);
 				Globals.ScriviTxt(ex.Message);
 				ProjectData.ClearProjectError();
 			}
@@ -148,7 +133,7 @@ namespace BusinessLogService
 					int tempoCiclo = checked(Globals.TempoCiclo * 60000);
 					System.Timers.Timer timer = new System.Timers.Timer()
 					{
-						Interval = (double)tempoCiclo,
+						Interval = tempoCiclo,
 						Enabled = true
 					};
 					timer.Elapsed += new ElapsedEventHandler(BusinessLogService.Blog.OnTimedEvent);
@@ -160,10 +145,9 @@ namespace BusinessLogService
 					Globals.ScriviTxt("Configurazione mancante");
 				}
 			}
-			catch (Exception exception)
+			catch (Exception ex)
 			{
-				ProjectData.SetProjectError(exception);
-				Exception ex = exception;
+				ProjectData.SetProjectError(ex);
 				Globals.ScriviTxt(ex.Message);
 				ProjectData.ClearProjectError();
 			}
@@ -178,10 +162,7 @@ namespace BusinessLogService
 		[DebuggerStepThrough]
 		private void InitializeComponent()
 		{
-			checked
-			{
-				this.ServiceName = "BlogService";
-			}
+			this.ServiceName = "BlogService";
 		}
 	}
 }
