@@ -83,7 +83,7 @@ namespace BusinessLogService
 
 		static Globals()
 		{
-			Globals.FileConfigurazione = My.MyProject.Application.Info.DirectoryPath + "\\" + "config.xml";
+			Globals.FileConfigurazione = My.MyProject.Application.Info.DirectoryPath + "\\config.xml";
 			Globals.CR = new ConfigManager(Globals.FileConfigurazione, true);
 			// The key of the encrypted settings is the machine's own, in its environment, not in the program.
 			string chiave = Environment.GetEnvironmentVariable("BLOG_CHIAVE");
@@ -96,18 +96,15 @@ namespace BusinessLogService
 		public static string CercaInMessaggio(string messaggio, string voce, string chiave)
 		{
 			string stringaLeft = string.Empty;
-			string str;
+			string testoVoce;
 			if (messaggio.ToLower().Contains(voce))
 			{
-				int num = messaggio.ToLower().IndexOf(voce);
-				checked
-				{
-					str = messaggio.ToLower().Substring(num);
-				}
-				stringaLeft = Globals.GetStringaLeft(Globals.GetStringa(str, "\r"), chiave);
+				int posVoce = messaggio.ToLower().IndexOf(voce);
+				testoVoce = messaggio.ToLower().Substring(posVoce);
+				stringaLeft = Globals.GetStringaLeft(Globals.GetStringa(testoVoce, "\r"), chiave);
 				if (Operators.CompareString(stringaLeft, "", false) == 0)
 				{
-					stringaLeft = str;
+					stringaLeft = testoVoce;
 				}
 			}
 			return stringaLeft;
@@ -116,7 +113,7 @@ namespace BusinessLogService
 		public static string GetStringa(string testo, string FinoA)
 		{
 			string stringa;
-			string str;
+			string carattere;
 			if (Operators.CompareString(testo, "", false) != 0)
 			{
 				if (Operators.CompareString(FinoA, "", false) != 0)
@@ -124,15 +121,15 @@ namespace BusinessLogService
 					stringa = "";
 					checked
 					{
-						int num = Strings.Len(testo);
-						for (int i = 1; i <= num; i++)
+						int lunghezza = Strings.Len(testo);
+						for (int i = 1; i <= lunghezza; i++)
 						{
-							str = Strings.Mid(testo, i, 1);
-							if (Operators.CompareString(str, FinoA, false) == 0)
+							carattere = Strings.Mid(testo, i, 1);
+							if (Operators.CompareString(carattere, FinoA, false) == 0)
 							{
 								break;
 							}
-							stringa = string.Concat(stringa, str);
+							stringa = string.Concat(stringa, carattere);
 						}
 					}
 				}
@@ -151,7 +148,7 @@ namespace BusinessLogService
 		public static string GetStringaLeft(string testo, string FinoA)
 		{
 			string stringa;
-			string str;
+			string carattere;
 			if (Operators.CompareString(testo, "", false) != 0)
 			{
 				if (Operators.CompareString(FinoA, "", false) != 0)
@@ -161,12 +158,12 @@ namespace BusinessLogService
 					{
 						for (int i = Strings.Len(testo); i >= 1; i--)
 						{
-							str = Strings.Mid(testo, i, 1);
-							if (Operators.CompareString(str, FinoA, false) == 0)
+							carattere = Strings.Mid(testo, i, 1);
+							if (Operators.CompareString(carattere, FinoA, false) == 0)
 							{
 								break;
 							}
-							stringa = string.Concat(str, stringa);
+							stringa = string.Concat(carattere, stringa);
 						}
 					}
 				}
@@ -184,29 +181,29 @@ namespace BusinessLogService
 
 		public static string IfNull(object valore, string valorenull = "")
 		{
-			string str;
+			string risultato;
 			if (valore != null && valore != DBNull.Value && Operators.CompareString(valore.ToString(), string.Empty, false) != 0)
 			{
-				str = valore.ToString();
+				risultato = valore.ToString();
 			}
 			else
 			{
-				str = valorenull;
+				risultato = valorenull;
 			}
-			return str;
+			return risultato;
 		}
 
 		public static void ScriviTxt(string Testo)
 		{
 			StreamWriter streamWriter;
-			string directoryPath = My.MyProject.Application.Info.DirectoryPath + "\\RegService.log";
-			if (!System.IO.File.Exists(directoryPath))
+			string fileLog = My.MyProject.Application.Info.DirectoryPath + "\\RegService.log";
+			if (!System.IO.File.Exists(fileLog))
 			{
-				streamWriter = System.IO.File.CreateText(directoryPath);
+				streamWriter = System.IO.File.CreateText(fileLog);
 			}
 			else
 			{
-				streamWriter = System.IO.File.AppendText(directoryPath);
+				streamWriter = System.IO.File.AppendText(fileLog);
 			}
 			streamWriter.WriteLine(string.Concat(DateTime.Now.ToString(), " - ", Testo));
 			streamWriter.Flush();
