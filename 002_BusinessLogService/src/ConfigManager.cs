@@ -29,7 +29,7 @@ namespace BusinessLogService
 					fileInfo.Directory.Create();
 				}
 				xmldoc.AppendChild(xmldoc.CreateXmlDeclaration("1.0", "utf-8", ""));
-				xmldoc.AppendChild(xmldoc.CreateElement("configuration"));
+				xmldoc.AppendChild(xmldoc.CreateElement(ConfigSectionName));
 				xmldoc.Save(m_FileName);
 			}
 			else
@@ -40,29 +40,29 @@ namespace BusinessLogService
 
 		public string LeggiValoreConfig(string Chiave)
 		{
-			string str = string.Empty;
-			XmlElement xmlElement = TrovaNodo("configuration", xmldoc);
-			XmlElement xmlElement1 = TrovaNodo(Chiave, xmlElement);
-			if (xmlElement1 != null)
+			string valore = string.Empty;
+			XmlElement sezione = TrovaNodo(ConfigSectionName, xmldoc);
+			XmlElement nodo = TrovaNodo(Chiave, sezione);
+			if (nodo != null)
 			{
-				str = xmlElement1.Attributes["valore"].Value;
+				valore = nodo.Attributes[ValueAttributeName].Value;
 			}
-			return str;
+			return valore;
 		}
 
 		public void SalvaConfig(string Chiave, string Valore)
 		{
-			XmlElement xmlElement = TrovaNodo("configuration", xmldoc);
-			XmlElement xmlElement1 = TrovaNodo(Chiave, xmlElement);
-			if (xmlElement1 != null)
+			XmlElement sezione = TrovaNodo(ConfigSectionName, xmldoc);
+			XmlElement nodo = TrovaNodo(Chiave, sezione);
+			if (nodo != null)
 			{
-				xmlElement1.Attributes["valore"].Value = Valore;
+				nodo.Attributes[ValueAttributeName].Value = Valore;
 			}
 			else
 			{
-				xmlElement1 = xmldoc.CreateElement(Chiave);
-				xmlElement1.SetAttribute("valore", Valore);
-				xmlElement.AppendChild(xmlElement1);
+				nodo = xmldoc.CreateElement(Chiave);
+				nodo.SetAttribute(ValueAttributeName, Valore);
+				sezione.AppendChild(nodo);
 			}
 			if (m_CreaBackup)
 			{
@@ -73,11 +73,11 @@ namespace BusinessLogService
 
 		private void CreaBackup()
 		{
-			string str = m_FileName + ".bak";
+			string fileBak = m_FileName + ".bak";
 			try
 			{
-				System.IO.File.Delete(str);
-				System.IO.File.Copy(m_FileName, str);
+				System.IO.File.Delete(fileBak);
+				System.IO.File.Copy(m_FileName, fileBak);
 			}
 			catch (Exception exception)
 			{
@@ -88,18 +88,18 @@ namespace BusinessLogService
 
 		private XmlElement TrovaNodo(string NomeNodo, XmlNode nd)
 		{
-			XmlNode item = null;
+			XmlNode trovato = null;
 			System.Collections.IEnumerator enumerator = nd.ChildNodes.GetEnumerator();
 			while (enumerator.MoveNext())
 			{
-				XmlNode current = (XmlNode)enumerator.Current;
-				if (Operators.CompareString(current.Name, NomeNodo, false) == 0)
+				XmlNode figlio = (XmlNode)enumerator.Current;
+				if (Operators.CompareString(figlio.Name, NomeNodo, false) == 0)
 				{
-					item = current;
+					trovato = figlio;
 					break;
 				}
 			}
-			return (XmlElement)item;
+			return (XmlElement)trovato;
 		}
 	}
 }
