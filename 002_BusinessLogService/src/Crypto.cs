@@ -11,8 +11,8 @@ namespace BusinessLogService
 
 		private byte[] TruncateHash(string key, int length)
 		{
-			SHA1CryptoServiceProvider sHA1CryptoServiceProvider = new SHA1CryptoServiceProvider();
-			byte[] hash = sHA1CryptoServiceProvider.ComputeHash(Encoding.Unicode.GetBytes(key));
+			SHA1CryptoServiceProvider sha1 = new SHA1CryptoServiceProvider();
+			byte[] hash = sha1.ComputeHash(Encoding.Unicode.GetBytes(key));
 			byte[] result = new byte[length];
 			Array.Copy(hash, result, Math.Min(hash.Length, length));
 			return result;
@@ -30,19 +30,19 @@ namespace BusinessLogService
 			byte[] bytes = Encoding.Unicode.GetBytes(textinput);
 			MemoryStream memoryStream = new MemoryStream();
 			CryptoStream cryptoStream = new CryptoStream(memoryStream, TripleDes.CreateEncryptor(), CryptoStreamMode.Write);
-			cryptoStream.Write(bytes, 0, (int)bytes.Length);
+			cryptoStream.Write(bytes, 0, bytes.Length);
 			cryptoStream.FlushFinalBlock();
 			return Convert.ToBase64String(memoryStream.ToArray());
 		}
 
 		public string DecryptData(string encryptedtext)
 		{
-			byte[] numArray = Convert.FromBase64String(encryptedtext);
+			byte[] encryptedBytes = Convert.FromBase64String(encryptedtext);
 			MemoryStream memoryStream = new MemoryStream();
 			CryptoStream cryptoStream = new CryptoStream(memoryStream, TripleDes.CreateDecryptor(), CryptoStreamMode.Write);
 			if (string.Compare(encryptedtext, "") > 0)
 			{
-				cryptoStream.Write(numArray, 0, (int)numArray.Length);
+				cryptoStream.Write(encryptedBytes, 0, encryptedBytes.Length);
 				cryptoStream.FlushFinalBlock();
 			}
 			return Encoding.Unicode.GetString(memoryStream.ToArray());
