@@ -85,11 +85,11 @@ namespace BusinessLogUpdater
                 // file here changes no result. It only leaves the file encrypted again afterwards.
                 this.DeCriptaFile(m_FileName);
             }
-            System.Xml.XmlElement nd = this.TrovaNodo(ConfigSectionName, xmldoc);
-            System.Xml.XmlElement nd2 = this.TrovaNodo(Chiave, nd);
-            if (nd2 != null)
+            System.Xml.XmlElement sezione = this.TrovaNodo(ConfigSectionName, xmldoc);
+            System.Xml.XmlElement nodo = this.TrovaNodo(Chiave, sezione);
+            if (nodo != null)
             {
-                retValue = nd2.Attributes[ValueAttributeName].Value;
+                retValue = nodo.Attributes[ValueAttributeName].Value;
             }
             if (m_Cripta)
             {
@@ -104,19 +104,19 @@ namespace BusinessLogUpdater
         /// </summary>
         public void SalvaConfig(string Chiave, string Valore)
         {
-            System.Xml.XmlElement nd = TrovaNodo(ConfigSectionName, xmldoc);
+            System.Xml.XmlElement sezione = TrovaNodo(ConfigSectionName, xmldoc);
 
-            System.Xml.XmlElement nd2 = TrovaNodo(Chiave, nd);
+            System.Xml.XmlElement nodo = TrovaNodo(Chiave, sezione);
 
-            if (nd2 == null)
+            if (nodo == null)
             {
-                nd2 = xmldoc.CreateElement(Chiave);
-                nd2.SetAttribute(ValueAttributeName, Valore);
-                nd.AppendChild(nd2);
+                nodo = xmldoc.CreateElement(Chiave);
+                nodo.SetAttribute(ValueAttributeName, Valore);
+                sezione.AppendChild(nodo);
             }
             else
             {
-                nd2.Attributes[ValueAttributeName].Value = Valore;
+                nodo.Attributes[ValueAttributeName].Value = Valore;
             }
 
             // The backup copies the file as it was before this save, so the .bak file holds the
@@ -147,7 +147,6 @@ namespace BusinessLogUpdater
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception _Exception = ex;
                 ProjectData.ClearProjectError();
             }
         }
@@ -158,17 +157,17 @@ namespace BusinessLogUpdater
         /// </summary>
         private System.Xml.XmlElement TrovaNodo(string NomeNodo, System.Xml.XmlNode nd)
         {
-            System.Xml.XmlNode nd2 = null;
+            System.Xml.XmlNode trovato = null;
             IEnumerator enumerator = null;
             try
             {
                 enumerator = nd.ChildNodes.GetEnumerator();
                 while (enumerator.MoveNext())
                 {
-                    System.Xml.XmlNode nd3 = (System.Xml.XmlNode)enumerator.Current;
-                    if (Operators.CompareString(nd3.Name, NomeNodo, false) == 0)
+                    System.Xml.XmlNode figlio = (System.Xml.XmlNode)enumerator.Current;
+                    if (Operators.CompareString(figlio.Name, NomeNodo, false) == 0)
                     {
-                        nd2 = nd3;
+                        trovato = figlio;
                         break;
                     }
                 }
@@ -180,7 +179,7 @@ namespace BusinessLogUpdater
                     ((IDisposable)enumerator).Dispose();
                 }
             }
-            return (System.Xml.XmlElement)nd2;
+            return (System.Xml.XmlElement)trovato;
         }
 
         /// <summary>

@@ -59,11 +59,11 @@ namespace BusinessLogUpdater
         {
             string retValue = string.Empty;
             
-            System.Xml.XmlElement nd = this.TrovaNodo(ConfigSectionName, xmldoc);
-            System.Xml.XmlElement nd2 = this.TrovaNodo(Chiave, nd);
-            if (nd2 != null)
+            System.Xml.XmlElement sezione = this.TrovaNodo(ConfigSectionName, xmldoc);
+            System.Xml.XmlElement nodo = this.TrovaNodo(Chiave, sezione);
+            if (nodo != null)
             {
-                retValue = nd2.Attributes[lang].Value;
+                retValue = nodo.Attributes[lang].Value;
             }
                         
             return retValue;
@@ -84,7 +84,6 @@ namespace BusinessLogUpdater
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception _Exception = ex;
                 ProjectData.ClearProjectError();
             }
         }
@@ -95,17 +94,17 @@ namespace BusinessLogUpdater
         /// </summary>
         private System.Xml.XmlElement TrovaNodo(string NomeNodo, System.Xml.XmlNode nd)
         {
-            System.Xml.XmlNode nd2 = null;
+            System.Xml.XmlNode trovato = null;
             IEnumerator enumerator = null;
             try
             {
                 enumerator = nd.ChildNodes.GetEnumerator();
                 while (enumerator.MoveNext())
                 {
-                    System.Xml.XmlNode nd3 = (System.Xml.XmlNode)enumerator.Current;
-                    if (Operators.CompareString(nd3.Name, NomeNodo, false) == 0)
+                    System.Xml.XmlNode figlio = (System.Xml.XmlNode)enumerator.Current;
+                    if (Operators.CompareString(figlio.Name, NomeNodo, false) == 0)
                     {
-                        nd2 = nd3;
+                        trovato = figlio;
                         break;
                     }
                 }
@@ -119,7 +118,7 @@ namespace BusinessLogUpdater
             }
             // Null when nothing matched. LeggiValore relies on this to return an empty string for
             // unknown keys.
-            return (System.Xml.XmlElement)nd2;
+            return (System.Xml.XmlElement)trovato;
         }
     }
 }
