@@ -26,7 +26,7 @@ namespace BusinessLogUpdater
 
             byte[] HashKey = System.Text.Encoding.Unicode.GetBytes(key);
 
-            return (byte[])Utils.CopyArray((Array)SHA.ComputeHash(HashKey), new Byte[length - 1 + 1]);
+            return (byte[])Utils.CopyArray(SHA.ComputeHash(HashKey), new byte[length]);
         }
 
         public Crypto(string key)
