@@ -47,7 +47,6 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
                 catch (Exception ex)
                 {
                     ProjectData.SetProjectError(ex);
-                    Exception _Exception = ex;
                     retValue = "en";
                     ProjectData.ClearProjectError();
                 }
@@ -80,9 +79,9 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
         {
             try
             {
-                bool frm = System.IO.File.Exists(Application.StartupPath + "\\businesslogcloud.exe");
+                bool esisteCloud = System.IO.File.Exists(Application.StartupPath + "\\businesslogcloud.exe");
 
-                bool service = System.IO.File.Exists(Application.StartupPath + "\\blogservice.exe");
+                bool esisteVecchioServizio = System.IO.File.Exists(Application.StartupPath + "\\blogservice.exe");
 
                 // Both checks run before anything is stopped, so each service is stopped only if
                 // it was already running. The main service is restarted later no matter its
@@ -90,12 +89,12 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
                 bool isRunning = this.StatoServizio("BusinessLogService", "");
                 bool isRunningold = this.StatoServizio("BLogService", "");
 
-                if (service)
+                if (esisteVecchioServizio)
                 {
                     MessageBox.Show(Traduzioni.Traduci("msg.blogupdater.uno", LinguaAttiva), Traduzioni.Traduci("msg.blogupdater.due", LinguaAttiva), MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }
 
-                if (!frm)
+                if (!esisteCloud)
                 {
                     MessageBox.Show(Traduzioni.Traduci("msg.blogupdater.tre", LinguaAttiva), Traduzioni.Traduci("msg.blogupdater.quattro", LinguaAttiva), MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 }                
@@ -157,8 +156,7 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception _Exception = ex;
-                MessageBox.Show(_Exception.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
                 ProjectData.ClearProjectError();
             }
         }
@@ -170,37 +168,37 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
         /// </summary>
         private bool StatoServizio(string nomeServizio, string macchina)
         {
-            bool strRet = false;
-            ServiceController[] sc;
+            bool inEsecuzione = false;
+            ServiceController[] servizi;
             if (Operators.CompareString(macchina, "", false) == 0)
             {
-                sc = ServiceController.GetServices();
+                servizi = ServiceController.GetServices();
             }
             else
             {
-                sc = ServiceController.GetServices(macchina);
+                servizi = ServiceController.GetServices(macchina);
             }
-            foreach (ServiceController sc1 in sc)
+            foreach (ServiceController servizio in servizi)
             {
-                if (Operators.CompareString(sc1.ServiceName, nomeServizio, false) == 0)
+                if (Operators.CompareString(servizio.ServiceName, nomeServizio, false) == 0)
                 {
-                    if (sc1.Status == ServiceControllerStatus.Running)
+                    if (servizio.Status == ServiceControllerStatus.Running)
                     {
-                        strRet = true;
+                        inEsecuzione = true;
                     }
                     else
                     {
-                        strRet = false;
+                        inEsecuzione = false;
                     }
-                    sc1.Close();
+                    servizio.Close();
                     break;
                 }
             }
-            foreach (ServiceController sc1 in sc)
+            foreach (ServiceController servizio in servizi)
             {
-                sc1.Close();
+                servizio.Close();
             }
-            return strRet;
+            return inEsecuzione;
         }
 
         protected override void Dispose(bool disposing)
@@ -272,17 +270,17 @@ namespace BusinessLogUpdater.CsWinFormsBlackApp
             [MethodImpl(MethodImplOptions.Synchronized)]
             set
             {
-                EventHandler value2 = new EventHandler(this.BtnUpdate_Click);
+                EventHandler gestore = new EventHandler(this.BtnUpdate_Click);
                 SimpleButton btnUpdate = this._BtnUpdate;
                 if (btnUpdate != null)
                 {
-                    btnUpdate.Click -= value2;
+                    btnUpdate.Click -= gestore;
                 }
                 this._BtnUpdate = value;
                 btnUpdate = this._BtnUpdate;
                 if (btnUpdate != null)
                 {
-                    btnUpdate.Click += value2;
+                    btnUpdate.Click += gestore;
                 }
             }
         }
