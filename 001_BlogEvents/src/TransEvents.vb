@@ -1,7 +1,7 @@
 Imports System.Xml
 
 Public Class TransEvents
-    Private Shared CR As New ConfigManager("" & My.Application.Info.DirectoryPath & "\config.xml", True, False)
+    Private Shared CR As New ConfigManager(My.Application.Info.DirectoryPath & "\config.xml", True, False)
     ''' <summary>
     ''' Shared fields initialize in declaration order, so CR must stay above this line. If it were
     ''' moved below, LinguaAttiva would meet a Nothing CR, the Catch would swallow the error and the
@@ -18,16 +18,16 @@ Public Class TransEvents
     Private Shared Function CercaInMessaggio(messaggio As String, voce As String, chiave As String) As String
         Dim risultato As String = String.Empty
         If messaggio.ToLower.Contains(voce) Then
-            Dim pos_chiave As Integer = messaggio.ToLower.IndexOf(voce)
-            Dim stx As String = messaggio.ToLower.Substring(pos_chiave)
+            Dim pos_voce As Integer = messaggio.ToLower.IndexOf(voce)
+            Dim testo_voce As String = messaggio.ToLower.Substring(pos_voce)
             ' chiave is compared one character at a time, so a multi-character chiave never
             ' matches and the whole line comes back. CercaStatus relies on this and cuts after the
             ' last colon itself.
-            risultato = GetStringaLeft(GetStringa(stx, vbCr), chiave)
+            risultato = GetStringaLeft(GetStringa(testo_voce, vbCr), chiave)
             ' This fallback lets a section heading such as "newlogon:" return the remainder of the
             ' message, so the caller can run a second, narrower search on it.
             If risultato = "" Then
-                risultato = stx
+                risultato = testo_voce
             End If
         End If
         Return risultato
@@ -102,13 +102,13 @@ Public Class TransEvents
     ''' </summary>
     Private Shared ReadOnly Property LinguaAttiva() As String
         Get
-            Dim mystring As String
+            Dim lingua As String
             Try
-                mystring = IfNull(CR.LeggiValoreConfig("Lingua"), "it")
+                lingua = IfNull(CR.LeggiValoreConfig("Lingua"), "it")
             Catch ex As Exception
-                mystring = "it"
+                lingua = "it"
             End Try
-            Return mystring
+            Return lingua
         End Get
     End Property
     ''' <summary>
@@ -117,7 +117,6 @@ Public Class TransEvents
     ''' except "N/D".
     ''' </summary>
     Public Shared Function CercaUserLog(userlog As String, xtype As String) As String
-        Dim smsg As String = String.Empty
         If userlog = "" Then
             ' The "New Logon:" heading line ends with a colon, so this first call finds nothing
             ' after the colon and falls back to the whole rest of the message. The second call
